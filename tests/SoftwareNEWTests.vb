@@ -1,5 +1,3 @@
-Imports Delimiter = ObnorelPublic.Lib.Params.paramsListDelimiter
-
 Friend Module SchemeRows
     Public ReadOnly Columns As String() = {"GUID", "Description", "active", "isBrand", "fetchUrlSequence", "phoneId", "disablePoll", "priorPoll", "pollTimer", "pollIndex",
                                            "brandId", "ACSActive", "ACSServer", "maxLicences", "validUntil", "forceDisplayName", "forceUsername", "forceAuthUsername", "forcePassword"}
@@ -26,7 +24,7 @@ End Module
 Public Class SoftwareNEWTests
 
     Private Shared Function Value(apr As Byte(), path As String) As String
-        Return ObnorelPublic.Lib.Params.GetParamValue(System.Text.Encoding.UTF8.GetString(apr), path, Delimiter.LineBreak)
+        Return ObnorelPublic.Lib.Params.GetParamValue(System.Text.Encoding.UTF8.GetString(apr), path, ObnorelPublic.Lib.Params.paramsListDelimiter.LineBreak)
     End Function
 
     <Theory>

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Xml.Serialization
-
 Public Class StructuresTests
 
     Private Shared Function RoundTrip(Of T)(value As T) As T
