@@ -85,8 +85,8 @@ Public Class SoftwareNEW
         Dim errorMessage As String = ""
         Dim result() As Byte = Nothing
         If license.enableBranding And isBrand Then
-            Dim paramsC4 As List(Of PhoneParams.AprParam) = PhoneParams.GetDbAprParams(paramsE, paramsG, moreParams)
-            result = Software.GenerateAPR(errorMessage, templateVersion, False, GUID, paramsC4, license)
+            Dim aprParams As List(Of PhoneParams.AprParam) = PhoneParams.GetDbAprParams(paramsE, paramsG, moreParams)
+            result = Software.GenerateAPR(errorMessage, templateVersion, False, GUID, aprParams, license)
         Else
             Dim skipSIPUserDatainFetchURL As Boolean
             Dim skipSIPUserPWDinFetchURL As Boolean
